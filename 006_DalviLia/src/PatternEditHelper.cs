@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Windows.Forms;
 using Velnelia.Windows.Forms;
+using MessageBox = System.Windows.Forms.MessageBox;
 
 namespace DalviLia
 {
@@ -162,11 +163,11 @@ namespace DalviLia
 
 			if (dialog.CaseSensitive)
 			{
-				ReplacedText = StringHelperTest.StringHelper.ReplaceText(item.Path, dialog.TargetString, dialog.ReplaceString, StringHelperTest.StringHelper.CompareMethods.vbBinaryCompare);
+				ReplacedText = StringHelperTest.StringHelper.ReplaceText(item.Path, dialog.TargetString, dialog.ReplaceString, StringHelperTest.StringHelper.CompareMethods.Binary);
 			}
 			else
 			{
-				ReplacedText = StringHelperTest.StringHelper.ReplaceText(item.Path, dialog.TargetString, dialog.ReplaceString, StringHelperTest.StringHelper.CompareMethods.vbTextCompare);
+				ReplacedText = StringHelperTest.StringHelper.ReplaceText(item.Path, dialog.TargetString, dialog.ReplaceString, StringHelperTest.StringHelper.CompareMethods.Text);
 			}
 			
 			// 置換してよいかどうか問う
@@ -396,7 +397,7 @@ namespace DalviLia
 					listView.FocusedItem = listView.Items[0];
 				}
 
-				if (searchDirection == Velnelia.Windows.Forms.SearchDirection.Down)  // 下方向の場合
+				if (searchDirection == Velnelia.Windows.Forms.SearchDirection.Up)  // 上方向の場合
 				{
 					for (int i = listView.FocusedItem.Index - startIndex; 0 <= i; i--)
 					{

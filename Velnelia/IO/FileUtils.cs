@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using Microsoft.Win32;
 
 namespace Velnelia.IO
 {
@@ -65,6 +66,38 @@ namespace Velnelia.IO
 		public static long CompareLastWriteTime(string path1, string path2)
 		{
 			return File.GetLastWriteTimeUtc(path1).Ticks - File.GetLastWriteTimeUtc(path2).Ticks;
+		}
+
+		/// <summary>
+		/// Associates the extension with progId, whose shell verb (addKeyName, or open when it is
+		/// empty) runs command on the file.
+		/// </summary>
+		public static void RegisterExtension(string extension, string command, string progId, string addKeyName)
+		{
+			string verb = addKeyName.Length == 0 ? "open" : addKeyName;
+			using (RegistryKey key = Registry.ClassesRoot.CreateSubKey(extension))
+			{
+				key.SetValue("", progId);
+			}
+			using (RegistryKey key = Registry.ClassesRoot.CreateSubKey(progId + @"\shell\" + verb + @"\command"))
+			{
+				key.SetValue("", "\"" + command + "\" \"%1\"");
+			}
+		}
+
+		/// <summary>
+		/// Removes the association that RegisterExtension made.
+		/// </summary>
+		public static void UnRegisterExtension(string extension, string progId)
+		{
+			using (RegistryKey key = Registry.ClassesRoot.OpenSubKey(extension))
+			{
+				if (key != null && progId.Equals(key.GetValue("")))
+				{
+					Registry.ClassesRoot.DeleteSubKeyTree(extension, false);
+				}
+			}
+			Registry.ClassesRoot.DeleteSubKeyTree(progId, false);
 		}
 	}
 }
