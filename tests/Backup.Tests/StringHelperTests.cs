@@ -1,0 +1,18 @@
+using StringHelperTest;
+using Xunit;
+
+namespace Backup.Tests
+{
+	public class StringHelperTests
+	{
+		[Theory]
+		[InlineData("/X/Axb/x", "x", StringHelper.CompareMethods.Text, "/y/Ayb/y")]
+		[InlineData("/X/Axb/x", "x", StringHelper.CompareMethods.Binary, "/X/Ayb/y")]
+		[InlineData("aAa", "aa", StringHelper.CompareMethods.Text, "ya")]
+		public void BothReplaceMethodsReplaceByTheCompareMethod(string text, string target, StringHelper.CompareMethods method, string expected)
+		{
+			Assert.Equal(expected, StringHelper.ReplaceText(text, target, "y", method));
+			Assert.Equal(expected, StringHelper.ReplaceTextB(text, target, "y", method));
+		}
+	}
+}
