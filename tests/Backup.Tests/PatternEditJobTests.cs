@@ -21,6 +21,8 @@ namespace Backup.Tests
 
 		public void Dispose()
 		{
+			// A new GlobalOption makes the pattern folder beside the running program.
+			System.IO.Directory.Delete(System.IO.Path.Combine(Application.StartupPath, "Patterns"), true);
 			folder.Dispose();
 		}
 

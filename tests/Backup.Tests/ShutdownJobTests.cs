@@ -97,6 +97,7 @@ namespace Backup.Tests
 				File.Delete(lastOpened);
 				File.Delete(Path.Combine(Application.StartupPath, "GlobalOption.dat"));
 				File.Delete(Path.Combine(Application.StartupPath, "DalviLia.Log"));
+				Directory.Delete(Path.Combine(Application.StartupPath, "Patterns"), true);
 			}
 		}
 	}
