@@ -86,5 +86,15 @@ namespace Backup.Tests
 			string file = SavePattern(TestFolder.Pattern("p2", folder.PathOf("gone"), folder.Dir("src")));
 			Assert.Contains("p2は無効なパターンです。処理を中止します。", TestFolder.Run(exe, file));
 		}
+
+		[Fact]
+		public void ShutdownAfterTheBackupReachesTheStandIn()
+		{
+			string file = SavePattern(TestFolder.Pattern("p", folder.Dir("dst")));
+
+			string output = TestFolder.Run(exe, file, "-w");
+
+			Assert.EndsWith("エラー回数: 0\n\n" + Gui.ShutdownRequest + "\n", output);
+		}
 	}
 }

@@ -284,5 +284,31 @@ namespace Backup.Tests
 			Menu("menuItemExit");
 			Assert.True(form.IsDisposed);
 		}
+
+		[Fact]
+		public void ShutdownAfterBackupRunsTheBackupsThenShutsDownAndKeepsTheWindow()
+		{
+			string file = folder.PathOf("p.tbrp");
+			TestFolder.Pattern("p", folder.Dir("dst")).SaveToFile(file);
+			File.WriteAllLines(lastOpened, new[] { file }, Encoding.Unicode);
+			Start();
+			Select("p");
+			ToolBar tools = Gui.Field<ToolBar>(form, "toolBarOperations");
+			CommandTable table = Gui.Field<CommandTable>(form, "table");
+			Worker worker = Gui.Field<Worker>(form, "worker");
+
+			string output = Gui.NativeOutput(folder.PathOf("stdout.txt"), () =>
+			{
+				Menu("menuItemShutDownAfterBackup", Gui.Click("Yes"));
+				Gui.Answer(() => Gui.Call(form, "toolBarOperations_ButtonClick", null, new ToolBarButtonClickEventArgs(tools.Buttons[10])), Gui.Click("Yes"));
+				Gui.WaitFor(() => table.GetItemCount() == 0 && !worker.IsWorking());
+			});
+
+			Assert.Equal(Gui.ShutdownRequest + "\n" + Gui.ShutdownRequest + "\n", output);
+			TextBox information = Gui.Field<TextBox>(form, "textBoxInformation");
+			Gui.WaitFor(() => information.Text.Split(new[] { "pのバックアップ完了" }, StringSplitOptions.None).Length == 3);
+			Assert.True(Gui.Field<MessageBoard>(form, "messageBoard").RequestShutDown);
+			Assert.False(form.IsDisposed);
+		}
 	}
 }

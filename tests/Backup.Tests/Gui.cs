@@ -1,5 +1,6 @@
 using System;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Xunit;
 
@@ -13,6 +14,38 @@ namespace Backup.Tests
 	/// </summary>
 	public static class Gui
 	{
+		/// <summary>
+		/// What the ExitWindowsEx stand-in prints for ShutdownAction.ShutDown.
+		/// </summary>
+		public const string ShutdownRequest = "ExitWindowsEx: flag 1 (shutdown)";
+
+		[DllImport("libc")] private static extern int dup(int fd);
+		[DllImport("libc")] private static extern int dup2(int fd, int fd2);
+		[DllImport("libc")] private static extern int open(string path, int flags, int mode);
+		[DllImport("libc")] private static extern int close(int fd);
+
+		/// <summary>
+		/// Runs the step with the process's native standard output sent to the file, and returns
+		/// what it wrote, so what the native stand-in prints can be read.
+		/// </summary>
+		public static string NativeOutput(string file, Action step)
+		{
+			int saved = dup(1);
+			int target = open(file, 0x41 /* O_WRONLY | O_CREAT */, 0x1b6);
+			dup2(target, 1);
+			close(target);
+			try
+			{
+				step();
+			}
+			finally
+			{
+				dup2(saved, 1);
+				close(saved);
+			}
+			return System.IO.File.ReadAllText(file);
+		}
+
 		public static T Field<T>(object owner, string name)
 		{
 			return (T)owner.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(owner);
