@@ -154,6 +154,7 @@ namespace Backup.Tests
 		{
 			pattern.SourcePathList.AddRange(new[] { "/X/a", "/x/b", "/x/c", "/x/d", "/y/e" });
 			string[] afterCancel = null;
+			var editorEnabled = new List<bool>();
 
 			Edit(editor =>
 			{
@@ -165,6 +166,7 @@ namespace Backup.Tests
 						Gui.Click("はい("), Gui.Click("いいえ"), Gui.Click("はい、以降全て"), Gui.Read(seen, "OK"));
 				};
 				Gui.Answer(() => Key(editor, Keys.R), replace);
+				editorEnabled.Add(editor.Enabled);
 				Gui.Answer(() => Key(editor, Keys.R), dialog =>
 				{
 					((FindReplaceDialog)dialog).ReplaceBeforeConfirm = true;
@@ -172,12 +174,15 @@ namespace Backup.Tests
 					((FindReplaceDialog)dialog).ReplaceString = "w";
 					Gui.Answer(() => Gui.Click("すべて置換")(dialog), Gui.Click("はい("), Gui.Click("キャンセル"));
 				});
+				editorEnabled.Add(editor.Enabled);
 				afterCancel = Paths(editor);
 				Gui.Click("OK")(editor);
 			});
 
 			Assert.Equal(new[] { "3個のアイテムを置換しました" }, seen);
 			Assert.Equal(new[] { "/w/a", "/x/b", "/z/c", "/z/d", "/y/e" }, afterCancel);
+			// Replace all hides the dialog; the editor must work again afterwards.
+			Assert.Equal(new[] { true, true }, editorEnabled);
 		}
 	}
 }

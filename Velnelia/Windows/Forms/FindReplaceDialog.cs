@@ -71,6 +71,19 @@ namespace Velnelia.Windows.Forms
 			buttonReplaceAll.Click += delegate(object sender, EventArgs e) { if (ReplaceAllButtonClick != null) ReplaceAllButtonClick(this, e); };
 		}
 
+		/// <summary>
+		/// Hiding the dialog while it is shown modally ends that showing, as on Windows; Mono
+		/// enables the forms it disabled again only when a DialogResult closes it.
+		/// </summary>
+		protected override void OnVisibleChanged(EventArgs e)
+		{
+			if (!Visible && Modal && DialogResult == DialogResult.None)
+			{
+				DialogResult = DialogResult.Cancel;
+			}
+			base.OnVisibleChanged(e);
+		}
+
 		private void Place(Control control, string text, int left, int top, int width)
 		{
 			control.Text = text;
