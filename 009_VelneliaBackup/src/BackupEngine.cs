@@ -481,7 +481,10 @@ namespace Velnelia.Backup
 			BackupPattern pattern
 			)
 		{
-			return pattern.BaseDestinationPath.StartsWith(sourcePath);
+			// True when the folder is the destination or lies under it, so only the destination's
+			// own subtree is skipped, not a source folder that holds it or shares its name's start.
+			return PathUtils.IncludeTrailingPathDelimiter(sourcePath).StartsWith(
+				PathUtils.IncludeTrailingPathDelimiter(Path.GetFullPath(pattern.BaseDestinationPath)));
 		}
 		
 		///

@@ -148,7 +148,12 @@ namespace Velnelia.Backup
 				logText.SaveToFile(logFileName, Encoding.Unicode);
 				
 				// ファイルサイズが十分小さくなるまで繰り返し
-				AdjustLogSize();
+				// A last line still over the limit can't be halved away, so the repeat stops once a
+				// pass removes nothing.
+				if (newCapacity > 0)
+				{
+					AdjustLogSize();
+				}
 			}
 			catch(Exception err)
 			{

@@ -116,6 +116,22 @@ namespace Backup.Tests
 		}
 
 		[Fact]
+		public void OnlyTheDestinationsOwnFolderIsSkipped()
+		{
+			folder.Write("src/a.txt", "a");
+			folder.Write("src/bak/old.txt", "o");
+			folder.Write("ab/b.txt", "b");
+			BackupPattern pattern = TestFolder.Pattern("p", folder.Dir("src/bak"), folder.PathOf("src"));
+
+			Assert.Equal(1, Backup(pattern).ExcludedDirectoryCount);
+			Assert.True(File.Exists(folder.PathOf("src/bak/src/a.txt")));
+			Assert.False(Directory.Exists(folder.PathOf("src/bak/src/bak")));
+
+			Backup(TestFolder.Pattern("q", folder.Dir("abc"), folder.PathOf("ab")));
+			Assert.True(File.Exists(folder.PathOf("abc/ab/b.txt")));
+		}
+
+		[Fact]
 		public void MissingSourcesAreSkippedAndBadDestinationsRefused()
 		{
 			BackupPattern pattern = TestFolder.Pattern("p", folder.Dir("dst"), folder.PathOf("none"));
@@ -143,6 +159,11 @@ namespace Backup.Tests
 			string[] lines = File.ReadAllLines(log, Encoding.Unicode);
 			Assert.EndsWith(" line 999", lines[lines.Length - 1]);
 			Assert.DoesNotContain(lines, l => l.EndsWith(" line 0"));
+
+			// One line over the limit can't be halved; the trim keeps it and returns.
+			File.WriteAllText(log, new string('x', 12 * 1024), Encoding.Unicode);
+			logger.AdjustLogSize();
+			Assert.Single(File.ReadAllLines(log, Encoding.Unicode));
 		}
 	}
 }
