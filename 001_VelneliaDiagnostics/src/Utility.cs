@@ -12,7 +12,7 @@ namespace Velnelia.Diagnostics
 			{
 				throw new ArgumentNullException("commandLine");
 			}
-			if(commandLine == string.Empty)
+			if(commandLine.Trim() == string.Empty)
 			{
 				throw new ArgumentException("commandLine == string.Empty");
 			}
@@ -30,6 +30,10 @@ namespace Velnelia.Diagnostics
 					throw new ArgumentException("commandLine is Invalid: " + commandLine);
 				}
 				int index = commandLine.IndexOf(chDoubleQuotes, 1);
+				if(index == -1)
+				{
+					throw new ArgumentException("commandLine is Invalid: " + commandLine);
+				}
 				// Example: "C:\a b\x.exe" -v gives FileName C:\a b\x.exe and Arguments -v.
 				structPSI.FileName = commandLine.Substring(1, index - 1);
 				try
