@@ -77,6 +77,20 @@ namespace Backup.Tests
 		}
 
 		[Fact]
+		public void OkAgainOnTheSameUnitKeepsEachCheckedPatternOnce()
+		{
+			FenveTix.BackupUnit unit = new FenveTix.BackupUnit();
+			for (int i = 0; i < 2; i++)
+			{
+				using (Form dialog = new FenveTix.BackupUnitComposeDialog(unit, DalviLia.Common.GlobalOption.CreateGlobalOption(folder.PathOf("none.dat"))))
+				{
+					Gui.Answer(() => dialog.ShowDialog(), Gui.Click("OK"));
+				}
+			}
+			Assert.Equal(2, unit.BackupPatterns.Count);
+		}
+
+		[Fact]
 		public void CancelStopsWithoutCopying()
 		{
 			string output = RunWithDialog(Gui.Click("Cancel"));

@@ -74,10 +74,15 @@ namespace FenveTix
 			// シャットダウンのオン/オフ
 			backupUnit.NeedShutDown = radioButtonShutDownTrue.Checked;
 			
-			// Failures are only written to the console. If the pre-step throws, the post-step is
-			// skipped, and the remaining settings are still applied.
+			// Failures are only written to the console, as for the command line's switches: a
+			// command that can't be parsed stays unset, and the other one and the remaining
+			// settings are still applied.
 			try {
 				SetPreExecuteProcessStartInfo();
+			} catch (Exception ex) {
+				Console.WriteLine(ex.Message);
+			}
+			try {
 				SetPostExecuteProcessStartInfo();
 			} catch (Exception ex) {
 				Console.WriteLine(ex.Message);
@@ -98,16 +103,17 @@ namespace FenveTix
 			}
 			
 			// checkedListBoxPatternsをチェックし、バックアップ先を取得
+			// The checked patterns replace the unit's list, so OK on a unit composed before does
+			// not add them twice.
+			backupUnit.BackupPatterns.Clear();
 			foreach (BackupPattern pattern in checkedListBoxPatterns.CheckedItems) {
-				// This appends to whatever list the unit already holds and never clears it, so
-				// running TearDown twice adds the checked patterns again.
 				backupUnit.BackupPatterns.Add(pattern);
 			}
 
 			// BackupPatternのBaseDestinatinPathを変更する
 			if (checkBoxChangeBaseDestinationPath.Checked) {
-				// The path goes to every pattern in the unit, including ones present before the
-				// dialog. The combo text is used as typed, even if it is empty.
+				// The path goes to every checked pattern. The combo text is used as typed, even if
+				// it is empty.
 				foreach (BackupPattern bk in backupUnit.BackupPatterns) {
 					bk.BaseDestinationPath = comboBoxBaseDestinationPath.Text;
 				}
@@ -150,11 +156,12 @@ namespace FenveTix
 		}
 		void buttonBaseDestinationPathDialog_Click(object sender, EventArgs e)
 		{
-			FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog();
-			folderBrowserDialog.Description = "保存先";			
-			if (folderBrowserDialog.ShowDialog(this) == DialogResult.OK) {
-				comboBoxBaseDestinationPath.Text = folderBrowserDialog.SelectedPath;
-			}			
+			using (FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog()) {
+				folderBrowserDialog.Description = "保存先";			
+				if (folderBrowserDialog.ShowDialog(this) == DialogResult.OK) {
+					comboBoxBaseDestinationPath.Text = folderBrowserDialog.SelectedPath;
+				}			
+			}
 		}
 
 		protected override void Dispose(bool disposing)

@@ -315,16 +315,18 @@ namespace FenveTix
 		{
 			string path = string.Empty;
 
-			System.Windows.Forms.FolderBrowserDialog dialog = new System.Windows.Forms.FolderBrowserDialog();
-			dialog.Description = "バックアップ先";
-			System.Windows.Forms.DialogResult result = dialog.ShowDialog();
-			if( result == System.Windows.Forms.DialogResult.OK )
+			using( System.Windows.Forms.FolderBrowserDialog dialog = new System.Windows.Forms.FolderBrowserDialog() )
 			{
-				path = dialog.SelectedPath;
-			}
-			else
-			{
-				throw new ApplicationException( "ユーザーキャンセル" );
+				dialog.Description = "バックアップ先";
+				System.Windows.Forms.DialogResult result = dialog.ShowDialog();
+				if( result == System.Windows.Forms.DialogResult.OK )
+				{
+					path = dialog.SelectedPath;
+				}
+				else
+				{
+					throw new ApplicationException( "ユーザーキャンセル" );
+				}
 			}
 			return path;
 		}
@@ -379,12 +381,14 @@ namespace FenveTix
 				Console.WriteLine( MakeProcessExecuteMessage( info ) );
 				try
 				{
-					Process process = Process.Start( info );
-					// Polls every 200 ms until the command exits, so the backup does not start
-					// before the pre command has finished.
-					while( process.HasExited == false )
+					using( Process process = Process.Start( info ) )
 					{
-						System.Threading.Thread.Sleep( 200 );
+						// Polls every 200 ms until the command exits, so the backup does not start
+						// before the pre command has finished.
+						while( process.HasExited == false )
+						{
+							System.Threading.Thread.Sleep( 200 );
+						}
 					}
 				}
 				catch( Exception err )
