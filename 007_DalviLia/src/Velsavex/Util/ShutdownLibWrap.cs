@@ -50,6 +50,9 @@ namespace Velsavex.Util
 			IntPtr PreviousState,
 			IntPtr ReturnLength );
 
+		[ DllImport( "kernel32.dll", SetLastError=true ) ]
+		private static extern bool CloseHandle( IntPtr hObject );
+
 		/// <summary>
 		/// For WindowsNT
 		/// </summary>
@@ -139,21 +142,29 @@ namespace Velsavex.Util
 				throw new Exception("OpenProcessToken");
 			}
 
-			long luidValue = 0;
-			if( !LookupPrivilegeValue( null, "SeShutdownPrivilege", ref luidValue ) )
+			// The token is closed however the privilege steps end.
+			try
 			{
-				throw new Exception("LookupPrivilegeValue");
+				long luidValue = 0;
+				if( !LookupPrivilegeValue( null, "SeShutdownPrivilege", ref luidValue ) )
+				{
+					throw new Exception("LookupPrivilegeValue");
+				}
+				
+				TOKEN_PRIVILEGES tokenPriv = new TOKEN_PRIVILEGES();
+				tokenPriv.PrivilegeCount = 1;
+				tokenPriv.Privileges.Luid = luidValue;
+				tokenPriv.Privileges.Attributes = 0x00000002; // SE_PRIVILEGE_ENABLED
+				// BufferLength 0 and null PreviousState mean the previous privilege state is not
+				// returned.
+				if( !AdjustTokenPrivileges( token, false, ref tokenPriv, 0, IntPtr.Zero, IntPtr.Zero ))
+				{
+					throw new Exception("AdjustTokenPrivileges");
+				}
 			}
-			
-			TOKEN_PRIVILEGES tokenPriv = new TOKEN_PRIVILEGES();
-			tokenPriv.PrivilegeCount = 1;
-			tokenPriv.Privileges.Luid = luidValue;
-			tokenPriv.Privileges.Attributes = 0x00000002; // SE_PRIVILEGE_ENABLED
-			// BufferLength 0 and null PreviousState mean the previous privilege state is not
-			// returned.
-			if( !AdjustTokenPrivileges( token, false, ref tokenPriv, 0, IntPtr.Zero, IntPtr.Zero ))
+			finally
 			{
-				throw new Exception("AdjustTokenPrivileges");
+				CloseHandle( token );
 			}
 		}
 
