@@ -33,7 +33,9 @@ namespace StringHelperTest
                 string uppercaseOriginal = Expression.ToUpper();
 
                 locationOfText = uppercaseOriginal.IndexOf(SearchText);
-                while (locationOfText >= 0)
+                // An empty search text matches at every position and consumes nothing, so it
+                // replaces nothing and the text is returned as it is.
+                while (locationOfText >= 0 && SearchText.Length > 0)
                 {
                     intermediateResult = intermediateResult + Expression.Substring(0, locationOfText) + ReplaceText;
                     // Both strings are cut at the same offset so they stay aligned, and positions
@@ -77,7 +79,7 @@ namespace StringHelperTest
                 string uppercaseOriginal = Expression.ToUpper();
 
                 locationOfText = uppercaseOriginal.IndexOf(SearchText);
-                while (locationOfText >= 0)
+                while (locationOfText >= 0 && SearchText.Length > 0)
                 {
                     // This is the same lockstep slicing as in ReplaceText, but the pieces are
                     // appended to one builder instead of building a new string on every match.

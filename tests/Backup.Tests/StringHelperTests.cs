@@ -14,5 +14,16 @@ namespace Backup.Tests
 			Assert.Equal(expected, StringHelper.ReplaceText(text, target, "y", method));
 			Assert.Equal(expected, StringHelper.ReplaceTextB(text, target, "y", method));
 		}
+
+		[Fact]
+		public void AnEmptySearchTextIgnoringCaseLeavesTheText()
+		{
+			var replace = System.Threading.Tasks.Task.Run(() => new[] {
+				StringHelper.ReplaceText("aB", "", "y", StringHelper.CompareMethods.Text),
+				StringHelper.ReplaceTextB("aB", "", "y", StringHelper.CompareMethods.Text) });
+
+			Assert.True(replace.Wait(5000), "the replace never ended");
+			Assert.Equal(new[] { "aB", "aB" }, replace.Result);
+		}
 	}
 }
