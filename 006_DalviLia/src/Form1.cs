@@ -83,9 +83,12 @@ namespace DalviLia
 		/// </summary>
 		protected override void Dispose( bool disposing )
         {
-			// worker is assigned only in SetUp, called from Load, so the form must have loaded
-			// before it is disposed.
-			worker.Dispose ();
+			// worker is assigned only in SetUp, called from Load, so it is null when loading
+			// failed before it.
+			if (worker != null)
+			{
+				worker.Dispose ();
+			}
 			if( disposing )
                 if (components != null)
                 {
@@ -843,7 +846,12 @@ namespace DalviLia
 		
 		private void Form1_Closing (object sender, System.ComponentModel.CancelEventArgs e)
         {
-
+			// When loading failed before the worker was made there is no work or setting to keep,
+			// so the window closes as it is.
+			if (this.worker == null)
+			{
+				return;
+			}
             // Asks only when closing was not requested by a queued exit or shutdown command and
             // there is queued or running work; a close caused by RequestClose goes through without
             // a prompt.

@@ -299,11 +299,13 @@ namespace DalviLia
 
 		private void buttonSelectDefaultPatternDirectory_Click(object sender, System.EventArgs e)
 		{
-			FolderBrowserDialog dialog = new FolderBrowserDialog();
-			dialog.ShowNewFolderButton = true;
-			if (dialog.ShowDialog(this) == DialogResult.OK)
+			using (FolderBrowserDialog dialog = new FolderBrowserDialog())
 			{
-				this.textBoxDefaultPatternDirectory.Text = dialog.SelectedPath;
+				dialog.ShowNewFolderButton = true;
+				if (dialog.ShowDialog(this) == DialogResult.OK)
+				{
+					this.textBoxDefaultPatternDirectory.Text = dialog.SelectedPath;
+				}
 			}
 		}
 	}

@@ -1084,7 +1084,9 @@
                 // text. All other rows, and every subitem and header, use the default drawing.
                 if ( e.Item.Focused ) {
                     e.DrawBackground();
-                    e.Graphics.DrawRectangle(MakeFocusPen(), MakeFocusRectangle(e.Bounds));
+                    using (Pen focusPen = MakeFocusPen()) {
+                        e.Graphics.DrawRectangle(focusPen, MakeFocusRectangle(e.Bounds));
+                    }
                     e.DrawText();
                 }
                 else {

@@ -393,8 +393,10 @@ namespace DalviLia
 
 				if (listView.FocusedItem == null)
 				{
-					// This moves the list view's real focus, not just the enumeration's start.
+					// This moves the list view's real focus, not just the enumeration's start. No
+					// item was passed yet, so the first one is searched too.
 					listView.FocusedItem = listView.Items[0];
+					startIndex = 0;
 				}
 
 				if (searchDirection == Velnelia.Windows.Forms.SearchDirection.Up)  // 上方向の場合

@@ -61,12 +61,19 @@ namespace DalviLia
         /// </summary>
         private void ThreadProc()
         {
-            // The loop has no exit of its own; the thread ends only by Abort, and an exception
-            // from Execute is not caught here.
+            // The loop has no exit of its own; the thread ends only by Abort. An exception from
+            // Execute is shown on the message board, and the next command runs.
             while (true)
             {
                 ICommand currCommand = this.table.GetTopItem();
-                currCommand.Execute();
+                try
+                {
+                    currCommand.Execute();
+                }
+                catch (Exception err)
+                {
+                    this.messageBoard.AddMessages(err.Message);
+                }
             }
         } // end of ThreadProc()
 

@@ -227,6 +227,32 @@ namespace Backup.Tests
 		}
 
 		[Fact]
+		public void AFailedBackupIsShownAndTheNextOneStillRuns()
+		{
+			string file = folder.PathOf("p.tbrp");
+			TestFolder.Pattern("p", folder.Dir("dst")).SaveToFile(file);
+			File.WriteAllLines(lastOpened, new[] { file }, Encoding.Unicode);
+			string log = Path.Combine(Application.StartupPath, "DalviLia.Log");
+			Directory.CreateDirectory(log);
+			Start();
+			Select("p");
+			TextBox information = Gui.Field<TextBox>(form, "textBoxInformation");
+
+			try
+			{
+				Menu("menuItemExecuteBackup", Gui.Click("Yes"));
+				Gui.WaitFor(() => information.Text.Contains(log + "' is denied"));
+			}
+			finally
+			{
+				Directory.Delete(log);
+			}
+			Menu("menuItemExecuteBackup", Gui.Click("Yes"));
+
+			Gui.WaitFor(() => File.Exists(log) && information.Text.Split(new[] { "pのバックアップ完了" }, StringSplitOptions.None).Length == 3);
+		}
+
+		[Fact]
 		public void GlobalOptionsAreEditedSavedAndHonoured()
 		{
 			string file = folder.PathOf("p.tbrp");

@@ -130,6 +130,9 @@ namespace Backup.Tests
 						Gui.Click("次を検索")(find);
 						found.Add(sources.FocusedItem.Index);
 					};
+					// Nothing has the focus yet, so the first item is searched too.
+					((FindReplaceDialog)find).TargetString = "a";
+					Gui.Answer(next);
 					((FindReplaceDialog)find).TargetString = "b";
 					next();
 					next();
@@ -145,7 +148,7 @@ namespace Backup.Tests
 				Gui.Click("Cancel")(editor);
 			});
 
-			Assert.Equal(new[] { 1, 2, 1, 2, 2 }, found);
+			Assert.Equal(new[] { 0, 1, 2, 1, 2, 2 }, found);
 			Assert.Equal(new[] { "最後まで検索しました" }, seen);
 		}
 
