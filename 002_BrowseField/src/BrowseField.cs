@@ -382,7 +382,8 @@ namespace BrowseField
         [Category("Appearance")]
         [DefaultValue("")]
         [Description("If a path to a file is selected, this returns only the file name.")]
-        public string FileName => checked(_BrowseType == BrowseTypes.File & Text.IndexOf("\\", StringComparison.Ordinal) > -1) ? Text.Substring(checked(Text.LastIndexOf("\\", StringComparison.Ordinal) + 1)) : "";
+        // A text with no backslash, such as one FilenameOnly has cut, is the file name itself.
+        public string FileName => _BrowseType == BrowseTypes.File ? Text.Substring(checked(Text.LastIndexOf("\\", StringComparison.Ordinal) + 1)) : "";
 
         [Category("Behavior")]
         [DefaultValue(false)]

@@ -78,6 +78,7 @@ namespace Backup.Tests
 			Gui.Call(field, "TextBox1_DragDrop", null,
 				new DragEventArgs(new DataObject(DataFormats.FileDrop, new[] { "/x", @"C:\data\b.txt" }), 0, 0, 0, DragDropEffects.All, DragDropEffects.All));
 			Assert.Equal("b.txt", field.Text);
+			Assert.Equal("b.txt", field.FileName);
 			Assert.Equal(new[] { dir, file, "/x", "b.txt", "b.txt" }, changes);
 		}
 	}
