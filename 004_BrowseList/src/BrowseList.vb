@@ -132,6 +132,8 @@ Public Property InitialDirectoy() As String
                     ' the part after its last backslash.
                     Return Text.Substring(Text.LastIndexOf("\") + 1)
                 End If
+                ' An entry with no backslash, such as one added with FilenameOnly, is the name.
+                Return Text
             Else
                 Return ""
             End If
@@ -361,6 +363,7 @@ Public Property CaptionForeColor() As System.Drawing.Color
         Set(ByVal newFont As Font)
             LabelTop.Font = newFont
             LabelLeft.Font = newFont
+            Redraw()
         End Set
     End Property
 
@@ -560,24 +563,25 @@ Public Property MultiSelect() As Boolean
     Private Sub BrowseForFile()
         If OpenFileDialog1.ShowDialog = DialogResult.OK Then
 
-            ' FindString matches case-insensitively against the start of each item, so a path that
-            ' begins any existing entry counts as already listed and is not added again. For
-            ' example, with "C:\Data\Logs" in the list, picking "C:\Data" adds nothing and raises
-            ' no event.
-            If ListBox1.FindString(OpenFileDialog1.FileName) = -1 Then
-                If FilenameOnly Then
-                    ' LastIndexOf("\") + 1 keeps only the file name, for example "C:\a\b.txt"
-                    ' becomes "b.txt".
-                    ListBox1.Items.Add( _
-                    OpenFileDialog1.FileName.Substring(OpenFileDialog1.FileName.LastIndexOf("\") + 1))
+            ' FindStringExact matches whole entries case-insensitively, so only a path already
+            ' listed is not added again. For example, with "C:\Data\Logs" in the list, picking
+            ' "C:\Data" still adds it. With MultiSelect, each chosen file is taken in turn.
+            For Each chosenFile As String In OpenFileDialog1.FileNames
+                If ListBox1.FindStringExact(chosenFile) = -1 Then
+                    If FilenameOnly Then
+                        ' LastIndexOf("\") + 1 keeps only the file name, for example "C:\a\b.txt"
+                        ' becomes "b.txt".
+                        ListBox1.Items.Add( _
+                        chosenFile.Substring(chosenFile.LastIndexOf("\") + 1))
 
-                    RaiseEvent ItemAdded(Me, System.EventArgs.Empty)
-                Else
-                    ListBox1.Items.Add(OpenFileDialog1.FileName)
+                        RaiseEvent ItemAdded(Me, System.EventArgs.Empty)
+                    Else
+                        ListBox1.Items.Add(chosenFile)
 
-                    RaiseEvent ItemAdded(Me, System.EventArgs.Empty)
+                        RaiseEvent ItemAdded(Me, System.EventArgs.Empty)
+                    End If
                 End If
-            End If
+            Next
         End If
     End Sub
 
@@ -587,7 +591,7 @@ Public Property MultiSelect() As Boolean
     Private Sub BrowseForFolder()
 
         If FolderBrowserDialog1.ShowDialog = DialogResult.OK Then
-            If ListBox1.FindString(FolderBrowserDialog1.SelectedPath) = -1 Then
+            If ListBox1.FindStringExact(FolderBrowserDialog1.SelectedPath) = -1 Then
                 ListBox1.Items.Add(FolderBrowserDialog1.SelectedPath)
 
                 RaiseEvent ItemAdded(Me, System.EventArgs.Empty)
@@ -663,9 +667,9 @@ Public Property MultiSelect() As Boolean
             ' InputBox returns an empty string when the user cancels, so an empty result means the
             ' entry stays untouched.
             If Not newFilename = "" Then
-                ' The same prefix match applies here. Confirming the box without changing the text
-                ' finds the item itself, so nothing is written and ItemChanged is not raised.
-                If ListBox1.FindString(newFilename) = -1 Then
+                ' The same whole-entry match applies here. Confirming the box without changing the
+                ' text finds the item itself, so nothing is written and ItemChanged is not raised.
+                If ListBox1.FindStringExact(newFilename) = -1 Then
                     ' VerifySource is only checked on this edit path. Paths from the browse
                     ' dialogs and from drag and drop are added without an existence check.
                     If _verifySource = True Then
@@ -724,10 +728,10 @@ Public Property MultiSelect() As Boolean
         Const dataFormat = "FileDrop"
         Dim data As String() = CType(e.Data.GetData(dataFormat, False), String())
 
-        ' Files and folders are both accepted here whatever BrowseType is set to. The same prefix
-        ' rule skips paths that begin an existing entry.
+        ' Files and folders are both accepted here whatever BrowseType is set to. The same rule
+        ' skips paths already listed.
         For Each filename As String In data
-            If ListBox1.FindString(filename) = -1 Then
+            If ListBox1.FindStringExact(filename) = -1 Then
                 ' Only the last path segment is kept: "C:\a\b.txt" becomes "b.txt". With no
                 ' backslash, LastIndexOf gives -1, so the whole string is kept. The trim only
                 ' happens in File mode.

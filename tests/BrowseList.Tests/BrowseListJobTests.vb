@@ -54,10 +54,12 @@ Public Class BrowseListJobTests
         Dim first As String = Folder("data/logs")
         list.InitialDirectoy = first
         Answer(Sub() CallPrivate(list, "PictureAdd_Click", Nothing, EventArgs.Empty), Click("OK"))
-        list.InitialDirectoy = Path.Combine(root, "data")
+        ' A parent of a listed folder is a path of its own.
+        Dim parent As String = Path.Combine(root, "data")
+        list.InitialDirectoy = parent
         Answer(Sub() CallPrivate(list, "PictureAdd_Click", Nothing, EventArgs.Empty), Click("OK"))
         Drop(Path.Combine(root, "b.txt"), first)
-        Assert.Equal({first, Path.Combine(root, "b.txt")}, Items())
+        Assert.Equal({first, parent, Path.Combine(root, "b.txt")}, Items())
 
         list.SelectedIndex = 0
         Dim missing As String = Path.Combine(root, "missing")
@@ -65,17 +67,42 @@ Public Class BrowseListJobTests
         Assert.Equal({"The folder (" & missing & ") does not exist. No changes have been made."}, seen)
         Dim other As String = Folder("other")
         Answer(Sub() CallPrivate(list, "PictureEdit_Click", Nothing, EventArgs.Empty), Gui.Type(other))
+        Answer(Sub() CallPrivate(list, "PictureEdit_Click", Nothing, EventArgs.Empty), Gui.Type(root))
         list.VerifySource = False
-        list.SelectedIndex = 1
+        list.SelectedIndex = 2
         Answer(Sub() CallPrivate(list, "PictureEdit_Click", Nothing, EventArgs.Empty), Gui.Type(missing))
-        Assert.Equal({other, missing}, Items())
+        Assert.Equal({root, parent, missing}, Items())
 
         CallPrivate(list, "PictureDelete_Click", Nothing, EventArgs.Empty)
-        Assert.Equal({other}, Items())
+        Assert.Equal({root, parent}, Items())
+        list.SelectedIndex = 0
+        CallPrivate(list, "PictureDelete_Click", Nothing, EventArgs.Empty)
         list.SelectedIndex = 0
         CallPrivate(list, "PictureDelete_Click", Nothing, EventArgs.Empty)
         Assert.Empty(Items())
-        Assert.Equal({"added", "added", "changed", "changed", "removed", "removed"}, events)
+        Assert.Equal({"added", "added", "added", "changed", "changed", "changed", "removed", "removed", "removed"}, events)
+    End Sub
+
+    <Fact>
+    Public Sub FileModeAddsEachChosenFileAndNamesTheSelectedEntry()
+        Dim a As String = Path.Combine(root, "a.txt")
+        Dim c As String = Path.Combine(root, "c.txt")
+        File.WriteAllText(a, "a")
+        File.WriteAllText(c, "c")
+        list.BrowseType = Global.BrowseList.BrowseList.BrowseTypes.File
+        list.MultiSelect = True
+        list.InitialDirectoy = root
+        Answer(Sub() CallPrivate(list, "PictureAdd_Click", Nothing, EventArgs.Empty), _
+            Sub(dialog)
+                Find(Of ComboBox)(dialog, Function(box) box.DropDownStyle <> ComboBoxStyle.DropDownList).Text = """a.txt"" ""c.txt"""
+                Click("Open")(dialog)
+            End Sub)
+        Assert.Equal({a, c}, Items())
+
+        list.FilenameOnly = True
+        Drop("C:\data\b.txt")
+        list.SelectedIndex = 2
+        Assert.Equal("b.txt", list.FileName)
     End Sub
 
     <Fact>
