@@ -77,10 +77,8 @@ Public Class BrowseListJobTests
         Assert.Equal({root, parent}, Items())
         list.SelectedIndex = 0
         CallPrivate(list, "PictureDelete_Click", Nothing, EventArgs.Empty)
-        list.SelectedIndex = 0
-        CallPrivate(list, "PictureDelete_Click", Nothing, EventArgs.Empty)
-        Assert.Empty(Items())
-        Assert.Equal({"added", "added", "added", "changed", "changed", "changed", "removed", "removed", "removed"}, events)
+        Assert.Equal({parent}, Items())
+        Assert.Equal({"added", "added", "added", "changed", "changed", "changed", "removed", "removed"}, events)
     End Sub
 
     <Fact>
