@@ -17,8 +17,7 @@ namespace DalviLia
 			// The request flag is set before the attempt, so it stays set even if shutdown fails.
 			messageBoard.RequestShutDown = true;
 			//重要なアプリケーションが起動している時も、終了するので注意！
-			int flag = 0;
-			flag = 1;
+			int flag = ShutdownLibWrap.Shutdown;
 
 			// On failure a warning box is shown; no exception is raised.
 			if ( !ShutdownLibWrap.DoExitWindows( flag ) )

@@ -447,8 +447,7 @@ namespace FenveTix
 
 		private static void ShutDown()
 		{
-			int action = 0;
-			action = ( int )ShutdownAction.ShutDown;
+			int action = ( int )ShutdownAction.ShutDown;
 			if( ShutdownLibWrap.DoExitWindows( action ) == false )
 			{
 				Console.WriteLine( "シャットダウンに失敗しました" );
