@@ -258,7 +258,7 @@ namespace DalviLia
 			}
 			catch
 			{
-				option.LogSize = 30;
+				option.LogSize = GlobalOption.DEFAULT_LOG_SIZE;
 			}
 		}
 

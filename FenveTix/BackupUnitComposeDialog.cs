@@ -89,7 +89,7 @@ namespace FenveTix
 			}
 			
 			// アクティブなプロセス優先度
-			for (int i = 0; i <= 3; i++) {
+			for (int i = 0; i <= (int)ProcessPriority.High; i++) {
 				// The index depends on the Controls.Add order in InitializeComponent: 0
 				// BelowNormal, 1 Normal, 2 AboveNormal, 3 High. Reordering those calls changes the
 				// priority that is passed on, and a non-RadioButton child makes this cast throw.
