@@ -85,15 +85,15 @@ namespace DalviLia.Common
             // not caught and reach the caller.
             if (File.Exists(fileName))
             {
-                GlobalOption priority_pattern;
+                GlobalOption option;
                 XmlSerializer serializer = new XmlSerializer(typeof(GlobalOption));
                 // Must use the same encoding as SaveToFile (UTF-16), or the saved file will not
                 // read back.
                 using (TextReader reader = new StreamReader(fileName, Encoding.Unicode))
                 {
-                    priority_pattern = (GlobalOption)serializer.Deserialize(reader);
+                    option = (GlobalOption)serializer.Deserialize(reader);
                 }
-                return priority_pattern;
+                return option;
             }
             else
             {

@@ -303,13 +303,13 @@ namespace Velnelia.Backup
 			
 			foreach(string name in entryNameList)
 			{
-				string destPathName = string.Empty;
+				string sourcePathName = string.Empty;
 				
 				try
 				{
-	                destPathName = this.CombinePath(sourcePath, name);
+	                sourcePathName = this.CombinePath(sourcePath, name);
 									
-					if (! FileUtils.FileOrDirectoryExists(destPathName))
+					if (! FileUtils.FileOrDirectoryExists(sourcePathName))
 					{
 						FileUtils.DeleteFileOrDirectory(name);
 					}
@@ -349,8 +349,6 @@ namespace Velnelia.Backup
 		
 		protected string GetEntryName(string path)
 		{
-			string entryName = string.Empty;
-			
 			if (FileUtils.IsDrive(path))
 			{
 				// A drive root has no file name, so its first letter becomes the folder name.
