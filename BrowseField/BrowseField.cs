@@ -383,7 +383,7 @@ namespace BrowseField
         [DefaultValue("")]
         [Description("If a path to a file is selected, this returns only the file name.")]
         // A text with no backslash, such as one FilenameOnly has cut, is the file name itself.
-        public string FileName => _BrowseType == BrowseTypes.File ? Text.Substring(checked(Text.LastIndexOf("\\", StringComparison.Ordinal) + 1)) : "";
+        public string FileName => _BrowseType == BrowseTypes.File ? Text.Substring(Text.LastIndexOf("\\", StringComparison.Ordinal) + 1) : "";
 
         [Category("Behavior")]
         [DefaultValue(false)]
@@ -688,14 +688,14 @@ namespace BrowseField
             // twice for one path.
             if (_BrowseType == BrowseTypes.File & _FilenameOnly & Text.IndexOf("\\", StringComparison.Ordinal) > -1)
             {
-                Text = Text.Substring(checked(Text.LastIndexOf("\\", StringComparison.Ordinal) + 1));
+                Text = Text.Substring(Text.LastIndexOf("\\", StringComparison.Ordinal) + 1);
             }
             TextChangedEventHandler textChangedEvent = TextChangedEvent;
             if (textChangedEvent != null)
             {
                 // Subscribers get the inner text box as sender, not this control, and they see the
                 // text after any trimming.
-                textChangedEvent(RuntimeHelpers.GetObjectValue(sender), e);
+                textChangedEvent(sender, e);
             }
         }
 
@@ -753,32 +753,32 @@ namespace BrowseField
             {
                 // In Left style the minimum width is the side caption plus the browse icon, so the
                 // caption and icon are never clipped by a narrow layout.
-                if (Width < checked(LabelLeft.Width + PictureBox1.Width))
+                if (Width < LabelLeft.Width + PictureBox1.Width)
                 {
-                    Width = checked(LabelLeft.Width + PictureBox1.Width);
+                    Width = LabelLeft.Width + PictureBox1.Width;
                 }
 
                 // Height is pinned rather than floored: any resize snaps back to the text box
                 // height plus 4 pixels of padding, so designers cannot make the field taller.
-                if (Height != checked(TextBox1.Height + 4))
+                if (Height != TextBox1.Height + 4)
                 {
-                    Height = checked(TextBox1.Height + 4);
+                    Height = TextBox1.Height + 4;
                 }
             }
             else
             {
                 // OutDent uses the same minimum width as Top, so the indent width is not counted
                 // here.
-                if (Width < checked(LabelTop.Width + PictureBox1.Width))
+                if (Width < LabelTop.Width + PictureBox1.Width)
                 {
-                    Width = checked(LabelTop.Width + PictureBox1.Width);
+                    Width = LabelTop.Width + PictureBox1.Width;
                 }
 
                 // In Top and OutDent styles the height is pinned to caption plus text box plus 4.
                 // With a 16 px label and a 20 px box this gives 40, matching the designer size.
-                if (Height != checked(LabelTop.Height + TextBox1.Height + 4))
+                if (Height != LabelTop.Height + TextBox1.Height + 4)
                 {
-                    Height = checked(LabelTop.Height + TextBox1.Height + 4);
+                    Height = LabelTop.Height + TextBox1.Height + 4;
                 }
             }
         }
