@@ -160,14 +160,14 @@ namespace BrowseField
                 {
                     _TextBox1.DragDrop -= new DragEventHandler(TextBox1_DragDrop);
                     _TextBox1.DragEnter -= new DragEventHandler(TextBox1_DragEnter);
-                    _TextBox1.TextChanged -= new EventHandler(Textbox1_TextChanged);
+                    _TextBox1.TextChanged -= new EventHandler(TextBox1_TextChanged);
                 }
                 _TextBox1 = value;
                 if (_TextBox1 != null)
                 {
                     _TextBox1.DragDrop += new DragEventHandler(TextBox1_DragDrop);
                     _TextBox1.DragEnter += new DragEventHandler(TextBox1_DragEnter);
-                    _TextBox1.TextChanged += new EventHandler(Textbox1_TextChanged);
+                    _TextBox1.TextChanged += new EventHandler(TextBox1_TextChanged);
                 }
             }
         }
@@ -680,7 +680,7 @@ namespace BrowseField
             remove => TextChangedEvent = (TextChangedEventHandler)Delegate.Remove(TextChangedEvent, value);
         }
 
-        private void Textbox1_TextChanged(object sender, EventArgs e)
+        private void TextBox1_TextChanged(object sender, EventArgs e)
         {
             // When FilenameOnly is set in file mode, the text is cut back to the part after the
             // last backslash, so "C:\dir\a.txt" becomes "a.txt". Assigning Text raises TextChanged

@@ -98,7 +98,7 @@ Public Property InitialDirectoy() As String
             Return _outdent
         End Get
         Set(ByVal newOutDent As Integer)
-            _outDent = newOutDent
+            _outdent = newOutDent
             Redraw()
         End Set
     End Property
@@ -548,7 +548,7 @@ Public Property MultiSelect() As Boolean
             Return OpenFileDialog1.Multiselect
         End Get
         Set(ByVal newMultiselect As Boolean)
-            OpenFileDialog1.MultiSelect = newMultiselect
+            OpenFileDialog1.Multiselect = newMultiselect
 
         End Set
     End Property
@@ -675,7 +675,7 @@ Public Property MultiSelect() As Boolean
                     If _verifySource = True Then
                         If _browseType = BrowseTypes.File Then
                             If IO.File.Exists(newFilename) Then
-                                ListBox1.Items(ListBox1.SelectedIndex) = newfilename
+                                ListBox1.Items(ListBox1.SelectedIndex) = newFilename
                                 RaiseEvent ItemChanged(Me, e)
                             Else
                                 MsgBox("The file (" & newFilename & ") does not exist. No changes have been made.", _
@@ -683,7 +683,7 @@ Public Property MultiSelect() As Boolean
                             End If
                         Else
                             If IO.Directory.Exists(newFilename) Then
-                                ListBox1.Items(ListBox1.SelectedIndex) = newfilename
+                                ListBox1.Items(ListBox1.SelectedIndex) = newFilename
                                 RaiseEvent ItemChanged(Me, e)
                             Else
                                 MsgBox("The folder (" & newFilename & ") does not exist. No changes have been made.", _
@@ -692,7 +692,7 @@ Public Property MultiSelect() As Boolean
                             End If
                         End If
                     Else
-                        ListBox1.Items(ListBox1.SelectedIndex) = newfilename
+                        ListBox1.Items(ListBox1.SelectedIndex) = newFilename
                         RaiseEvent ItemChanged(Me, e)
                     End If
                 End If
